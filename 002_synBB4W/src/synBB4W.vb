@@ -204,8 +204,8 @@ Public Class synBB4W
                 intPos2 = CShort(InStr(intPos1, strParts(intReturn), ")"))
                 strParts(intReturn) = Left(strParts(intReturn), intPos1) & "-1)" & Mid(strParts(intReturn), intPos2 + 1)
             End If
-            ' Non-zero lower bounds are rewritten in place. "a%(1 To 10)" becomes "a%(10 - 1 -
-            ' 1)". An upper bound that starts with a letter gets "_" before it.
+            ' Non-zero lower bounds are rewritten in place. "a%(1 To 10)" becomes "a%(10 - 1)". An
+            ' upper bound that starts with a letter gets "_" before it.
             intPos1 = CShort(InStr(1, strParts(intReturn), " To "))
             If intPos1 > 1 Then
                 intPos2 = CShort(InStr(1, strParts(intReturn), "("))
@@ -216,7 +216,7 @@ Public Class synBB4W
                 Else
                     strPrefix = ""
                 End If
-                strParts(intReturn) = Left(strParts(intReturn), intPos2) & strPrefix & Mid(strParts(intReturn), intPos1 + 4, intPos3 - intPos1 - 4) & " - 1 - " & Mid(strParts(intReturn), intPos2 + 1, intPos1 - intPos2 - 1) & Mid(strParts(intReturn), intPos3)
+                strParts(intReturn) = Left(strParts(intReturn), intPos2) & strPrefix & Mid(strParts(intReturn), intPos1 + 4, intPos3 - intPos1 - 4) & " - " & Mid(strParts(intReturn), intPos2 + 1, intPos1 - intPos2 - 1) & Mid(strParts(intReturn), intPos3)
             End If
         Next
         intReturn = CShort(UBound(strParts))
@@ -924,7 +924,7 @@ err_formatdec:
     strName.StartsWith("case") Or strName.StartsWith("CASE") Or _
     strName.StartsWith("chain") Or strName.StartsWith("CHAIN") Or _
     strName.StartsWith("circle") Or strName.StartsWith("CIRCLE") Or _
-    strName.StartsWith("colour") Or strName.StartsWith("COLOR") Or _
+    strName.StartsWith("color") Or strName.StartsWith("COLOR") Or _
     strName.StartsWith("colour") Or strName.StartsWith("COLOUR") Or _
     strName.StartsWith("cos") Or strName.StartsWith("COS") Or _
     strName.StartsWith("data") Or strName.StartsWith("DATA") Or _
