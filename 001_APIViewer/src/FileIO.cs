@@ -1,5 +1,7 @@
 using System;
+using System.Collections.Generic;
 using System.Data;
+using System.IO;
 
 namespace APIViewer
 {
@@ -47,6 +49,48 @@ namespace APIViewer
     private DataSet LoadVisualBasic(string name, FileType type)
     {
       DataSet _APIDataSet = new DataSet();
+      foreach (string _tableName in new string[] { "Constants", "Types", "Enumerations", "Subroutines", "Functions" })
+      {
+        _APIDataSet.Tables.Add(_tableName).Columns.AddRange(new DataColumn[] { new DataColumn("Name"), new DataColumn("data") });
+      }
+
+      /* Blank lines, comments and other statements match none of the kinds and are skipped */
+      string[] _lines = File.ReadAllLines(name);
+      for (int i = 0; i < _lines.Length; i++)
+      {
+        string _line = _lines[i].Trim();
+        if (_line.StartsWith("Public "))
+          _line = _line.Substring(7);
+        else if (_line.StartsWith("Private "))
+          _line = _line.Substring(8);
+
+        if (_line.StartsWith("Const "))
+        {
+          int _equals = _line.IndexOf(" = ");
+          string _value = _line.Substring(_equals + 3);
+          if (_value.Contains("'"))
+            _value = _value.Substring(0, _value.IndexOf('\''));
+          _APIDataSet.Tables["Constants"].Rows.Add(_line.Substring(6, _equals - 6), _value.Trim());
+        }
+        else if (_line.StartsWith("Type ") || _line.StartsWith("Enum "))
+        {
+          /* The body lines stay as written, joined with CRLF as the plug-in splits them */
+          string _end = "End " + _line.Substring(0, 4);
+          List<string> _body = new List<string>();
+          for (i++; i < _lines.Length && !_lines[i].Trim().StartsWith(_end); i++)
+            _body.Add(_lines[i]);
+          _APIDataSet.Tables[_line.StartsWith("Type ") ? "Types" : "Enumerations"].Rows.Add(_line.Substring(5).Split(' ')[0], string.Join("\r\n", _body));
+        }
+        else if (_line.StartsWith("Declare Sub ") || _line.StartsWith("Declare Function "))
+        {
+          /* The text after Lib, with ByVal dropped and type characters for the plain numeric types */
+          int _lib = _line.IndexOf(" Lib ");
+          string _data = _line.Substring(_lib + 5).Replace("ByVal ", "").Replace(" As Integer", "%").Replace(" As Long", "&")
+            .Replace(" As Single", "!").Replace(" As Double", "#").Replace(" As Currency", "@");
+          _APIDataSet.Tables[_line.StartsWith("Declare Sub ") ? "Subroutines" : "Functions"].Rows.Add(_line.Substring(0, _lib).Split(' ')[2], _data);
+        }
+      }
+      _APIDataSet.AcceptChanges();
 
       return _APIDataSet;
     }
