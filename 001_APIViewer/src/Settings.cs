@@ -23,32 +23,32 @@ namespace APIViewer
       // The value is stored as the text of the bool, and a missing value falls back to the default
       // string, so a stored value that is not "True" or "False" makes Convert.ToBoolean throw.
       get { return Convert.ToBoolean(Registry.GetValue(_regPath, "ImportFunction", "true").ToString()); }
-      set { Registry.SetValue(_regPath, "ImportFunction", value, RegistryValueKind.String); }
+      set { Registry.SetValue(_regPath, "ImportFunction", value.ToString(), RegistryValueKind.String); }
     }
 
     public bool AutoFormat
     {
       get { return Convert.ToBoolean(Registry.GetValue(_regPath, "AutoFormat", "true").ToString()); }
-      set { Registry.SetValue(_regPath, "AutoFormat", value, RegistryValueKind.String); }
+      set { Registry.SetValue(_regPath, "AutoFormat", value.ToString(), RegistryValueKind.String); }
     }
 
     public bool SmartPrefixes
     {
       get { return Convert.ToBoolean(Registry.GetValue(_regPath, "SmartPrefixes", "true").ToString()); }
-      set { Registry.SetValue(_regPath, "SmartPrefixes", value, RegistryValueKind.String); }
+      set { Registry.SetValue(_regPath, "SmartPrefixes", value.ToString(), RegistryValueKind.String); }
     }
 
     public bool UseFN_LoadDLL
     {
       get { return Convert.ToBoolean(Registry.GetValue(_regPath, "UseFN_LoadDLL", "true").ToString()); }
-      set { Registry.SetValue(_regPath, "UseFN_LoadDLL", value, RegistryValueKind.String); }
+      set { Registry.SetValue(_regPath, "UseFN_LoadDLL", value.ToString(), RegistryValueKind.String); }
     }
 
     public bool UNICODE
     {
       // Unlike the other flags, Unicode defaults to off.
       get { return Convert.ToBoolean(Registry.GetValue(_regPath, "UNICODE", "false").ToString()); }
-      set { Registry.SetValue(_regPath, "UNICODE", value, RegistryValueKind.String); }
+      set { Registry.SetValue(_regPath, "UNICODE", value.ToString(), RegistryValueKind.String); }
     }
   }
 }

@@ -36,7 +36,9 @@ namespace APIViewer.Tests
       "  <Constants Name=\"WM_USER\">&amp;H400</Constants>\n" +
       "  <Constants Name=\"WM_APP\">&amp;H8000</Constants>\n" +
       "  <Types Name=\"POINTAPI\">    x As Long\n    y As Long</Types>\n" +
+      "  <Types Name=\"SIZE\">    cx As Long</Types>\n" +
       "  <Functions Name=\"GetTickCount\">\"kernel32\" ()&amp;</Functions>\n" +
+      "  <Functions Name=\"MessageBox\">\"user32\" Alias \"MessageBoxA\" (hwnd&amp;, lpText As String, lpCaption As String, wType&amp;)&amp;</Functions>\n" +
       "</APIViewer>\n";
 
     internal static string WriteFile(string extension, string text)
@@ -75,8 +77,9 @@ namespace APIViewer.Tests
       DataSet _set = new FileIO().Load(WriteFile(".xml", XmlFile), FileIO.FileType.Xml);
 
       Assert.Equal(new[] { "WM_USER|&H400", "WM_APP|&H8000" }, Rows(_set, "Constants"));
-      Assert.Equal(new[] { "POINTAPI|    x As Long\n    y As Long" }, Rows(_set, "Types"));
-      Assert.Equal(new[] { "GetTickCount|\"kernel32\" ()&" }, Rows(_set, "Functions"));
+      Assert.Equal(new[] { "POINTAPI|    x As Long\n    y As Long", "SIZE|    cx As Long" }, Rows(_set, "Types"));
+      Assert.Equal(new[] { "GetTickCount|\"kernel32\" ()&",
+        "MessageBox|\"user32\" Alias \"MessageBoxA\" (hwnd&, lpText As String, lpCaption As String, wType&)&" }, Rows(_set, "Functions"));
     }
 
     [Fact]
