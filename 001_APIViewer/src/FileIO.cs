@@ -67,9 +67,7 @@ namespace APIViewer
         if (_line.StartsWith("Const "))
         {
           int _equals = _line.IndexOf(" = ");
-          string _value = _line.Substring(_equals + 3);
-          if (_value.Contains("'"))
-            _value = _value.Substring(0, _value.IndexOf('\''));
+          string _value = _line.Substring(_equals + 3).Split('\'')[0];
           _APIDataSet.Tables["Constants"].Rows.Add(_line.Substring(6, _equals - 6), _value.Trim());
         }
         else if (_line.StartsWith("Type ") || _line.StartsWith("Enum "))
