@@ -14,7 +14,10 @@ namespace APIViewer
     {
       // Only the key path is kept; each property reads and writes through the static Registry
       // calls.
-      _regPath = Application.UserAppDataRegistry.ToString();
+      using (RegistryKey _key = Application.UserAppDataRegistry)
+      {
+        _regPath = _key.ToString();
+      }
     }
     #endregion
 
@@ -65,7 +68,10 @@ namespace APIViewer
 
     public AppSettings()
     {
-      regPath = Application.UserAppDataRegistry.ToString();
+      using (RegistryKey _key = Application.UserAppDataRegistry)
+      {
+        regPath = _key.ToString();
+      }
     }
 
     public void SetValue(string id, object value)

@@ -665,7 +665,7 @@ err_getfunc:
                 strParts(intPos1) = FixPointers(m_Name, strParts(intPos1), CStr(Nothing))
             End If
             ' Entscheidung ob Referenz-Symbol oder nicht!
-            If (InStr(1, strParts(intPos1), "^", vbTextCompare) And InStr(1, strParts(intPos1), "$", vbTextCompare)) Then
+            If InStr(1, strParts(intPos1), "^", vbTextCompare) > 0 And InStr(1, strParts(intPos1), "$", vbTextCompare) > 0 Then
                 strParts(intPos1) = Replace(strParts(intPos1), "^", "")
             End If
             ' Parameter neu einordnen (Optional)
