@@ -20,27 +20,23 @@ Public Class synBB4W
     End Property
     Public ReadOnly Property VarRanges() As Boolean
         Get
-            Dim GetVarRanges As Boolean = False
-            Return GetVarRanges
+            Return False
         End Get
     End Property
     Public ReadOnly Property Version() As String
         Get
-            Dim GetVersion As String = m_Version
-            Return GetVersion
+            Return m_Version
         End Get
     End Property
 
     Public ReadOnly Property Syntax() As String
         Get
-            Dim GetSyntax As String = m_Syntax
-            Return GetSyntax
+            Return m_Syntax
         End Get
     End Property
     Public Property ShowParams() As Boolean
         Get
-            Dim GetShowParams As Boolean = False
-            Return GetShowParams
+            Return False
         End Get
         Set(ByVal Value As Boolean)
             m_ShowParams = Value
@@ -48,8 +44,7 @@ Public Class synBB4W
     End Property
     Public Property AutoFormat() As Boolean
         Get
-            Dim GetAutoFormat As Boolean = True
-            Return GetAutoFormat
+            Return True
         End Get
         Set(ByVal Value As Boolean)
             m_AutoFormat = Value
@@ -57,8 +52,7 @@ Public Class synBB4W
     End Property
     Public Property ExplConst() As Boolean
         Get
-            Dim GetExplConst As Boolean = True
-            Return GetExplConst
+            Return True
         End Get
         Set(ByVal Value As Boolean)
             m_Expl_Const = Value
@@ -66,8 +60,7 @@ Public Class synBB4W
     End Property
     Public Property InsertAfterOption() As Boolean
         Get
-            Dim GetInsertAfterOption As Boolean = False
-            Return GetInsertAfterOption
+            Return False
         End Get
         Set(ByVal Value As Boolean)
             m_Insert_After_Option = Value
@@ -75,8 +68,7 @@ Public Class synBB4W
     End Property
     Public Property SmartPrefix() As Boolean
         Get
-            Dim GetSmartPrefix As Boolean = True
-            Return GetSmartPrefix
+            Return True
         End Get
         Set(ByVal Value As Boolean)
             m_SmartPrefix = Value
@@ -84,8 +76,7 @@ Public Class synBB4W
     End Property
     Public Property GetProcAddress() As Boolean
         Get
-            Dim GetLoadLib As Boolean = True
-            Return GetLoadLib
+            Return True
         End Get
         Set(ByVal Value As Boolean)
             m_GetProcAddress = Value
@@ -104,8 +95,7 @@ Public Class synBB4W
     End Sub
 
     Public Function InitPlugIn() As Boolean
-        Dim GetInitPlugIn As Boolean = True
-        Return GetInitPlugIn
+        Return True
     End Function
     Public Function GetType_Renamed(ByVal m_Name As String, ByVal m_Data As String) As String
         On Error GoTo err_gettype
