@@ -119,13 +119,13 @@ Public Class synBB4W
         Do
             intReturn = 0
             'Get fixed string dimensions from array
-            intPos1 = CShort(InStr(1, m_Data, " As String * "))
+            intPos1 = InStr(1, m_Data, " As String * ")
             If intPos1 > 1 Then
                 intReturn = 1
-                intPos2 = CShort(InStr(intPos1 + 13, m_Data, vbCrLf))
+                intPos2 = InStr(intPos1 + 13, m_Data, vbCrLf)
                 ' An apostrophe comment also ends the length. The "'" appended to the search text
                 ' means InStr always finds one, at worst just past the end.
-                Dim intPos As Short = CShort(InStr(intPos1 + 13, m_Data & "'", "'"))
+                Dim intPos As Short = InStr(intPos1 + 13, m_Data & "'", "'")
                 If intPos < intPos2 Then intPos2 = intPos
                 If intPos2 > intPos1 Then
                     If Mid(m_Data, intPos1 + 13, 1) < "0" Or Mid(m_Data, intPos1 + 13, 1) > "9" Then
@@ -163,43 +163,43 @@ Public Class synBB4W
         For intReturn = LBound(strParts) To UBound(strParts)
             ' Any " As " still left names a user type. "Pt As POINTAPI" becomes "Pt{} =
             ' POINTAPI{}, \ ", with the type name passed through VarName.
-            intPos1 = CShort(InStr(1, strParts(intReturn), " As "))
+            intPos1 = InStr(1, strParts(intReturn), " As ")
             If intPos1 > 1 Then
-                intPos2 = CShort(InStr(intPos1 + 4, strParts(intReturn), " "))
-                If intPos2 = 0 Then intPos2 = CShort(InStr(intPos1 + 4, strParts(intReturn) & vbCrLf, vbCrLf))
+                intPos2 = InStr(intPos1 + 4, strParts(intReturn), " ")
+                If intPos2 = 0 Then intPos2 = InStr(intPos1 + 4, strParts(intReturn) & vbCrLf, vbCrLf)
                 If intPos2 > intPos1 Then
                     strParts(intReturn) = Left(strParts(intReturn), intPos1 - 1) & "{} = " & VarName(Mid(strParts(intReturn), intPos1 + 4, intPos2 - intPos1 - 4)) & "{}, \ " & Mid(strParts(intReturn), intPos2)
                 End If
             End If
             ' Moves whatever sits between ")" and the next "," to just before "(". "\    a(5)&, \
             ' byte" becomes "\    a&(5), \ byte". At least one character must lie between them.
-            intPos1 = CShort(InStr(1, strParts(intReturn), ")"))
+            intPos1 = InStr(1, strParts(intReturn), ")")
             If intPos1 > 1 Then
-                intPos2 = CShort(InStr(intPos1, strParts(intReturn), ","))
+                intPos2 = InStr(intPos1, strParts(intReturn), ",")
                 If intPos2 - 1 > intPos1 Then
                     strLine = Mid(strParts(intReturn), intPos1 + 1, intPos2 - intPos1 - 1)
                     strParts(intReturn) = Left(strParts(intReturn), intPos1) & Mid(strParts(intReturn), intPos2)
-                    intPos2 = CShort(InStr(1, strParts(intReturn), "("))
+                    intPos2 = InStr(1, strParts(intReturn), "(")
                     strParts(intReturn) = Left(strParts(intReturn), intPos2 - 1) & strLine & Mid(strParts(intReturn), intPos2)
                 End If
             End If
             ' Runs after the move at 172, so the array bound now sits after the element type's
             ' "{}". The rewrite that follows depends on that layout.
             If InStr(1, strParts(intReturn), "{}(") > 1 Then
-                intPos1 = CShort(InStr(1, strParts(intReturn), "("))
-                intPos2 = CShort(InStr(intPos1, strParts(intReturn), ")"))
+                intPos1 = InStr(1, strParts(intReturn), "(")
+                intPos2 = InStr(intPos1, strParts(intReturn), ")")
                 strLine = Mid(strParts(intReturn), intPos1 + 1, intPos2 - intPos1 - 1)
                 strParts(intReturn) = Replace(strParts(intReturn), "{} = ", "&(" & strLine & ",!!^")
-                intPos1 = CShort(InStr(1, strParts(intReturn), "}("))
-                intPos2 = CShort(InStr(intPos1, strParts(intReturn), ")"))
+                intPos1 = InStr(1, strParts(intReturn), "}(")
+                intPos2 = InStr(intPos1, strParts(intReturn), ")")
                 strParts(intReturn) = Left(strParts(intReturn), intPos1) & "-1)" & Mid(strParts(intReturn), intPos2 + 1)
             End If
             ' Non-zero lower bounds are rewritten in place. "a%(1 To 10)" becomes "a%(10 - 1)". An
             ' upper bound that starts with a letter gets "_" before it.
-            intPos1 = CShort(InStr(1, strParts(intReturn), " To "))
+            intPos1 = InStr(1, strParts(intReturn), " To ")
             If intPos1 > 1 Then
-                intPos2 = CShort(InStr(1, strParts(intReturn), "("))
-                Dim intPos3 As Short = CShort(InStr(1, strParts(intReturn), ")"))
+                intPos2 = InStr(1, strParts(intReturn), "(")
+                Dim intPos3 As Short = InStr(1, strParts(intReturn), ")")
                 Dim strPrefix As String
                 If IsAlpha(Mid(strParts(intReturn), intPos1 + 4, 1)) Then
                     strPrefix = "_"
@@ -209,7 +209,7 @@ Public Class synBB4W
                 strParts(intReturn) = Left(strParts(intReturn), intPos2) & strPrefix & Mid(strParts(intReturn), intPos1 + 4, intPos3 - intPos1 - 4) & " - " & Mid(strParts(intReturn), intPos2 + 1, intPos1 - intPos2 - 1) & Mid(strParts(intReturn), intPos3)
             End If
         Next
-        intReturn = CShort(UBound(strParts))
+        intReturn = UBound(strParts)
         ' If no line contains ", \", intReturn drops to -1. Because Or does not short-circuit,
         ' strParts(-1) is still read, which raises an error, and the handler returns the REM line.
         Do Until InStr(1, strParts(intReturn), ", \", vbBinaryCompare) Or intReturn < 0
@@ -218,7 +218,7 @@ Public Class synBB4W
         ' This is the position of the "\" (searched from 2 to skip the leading continuation mark)
         ' minus 2, which is the comma before " \". "\    c%, \ int32" becomes "\    c% \ int32",
         ' so the last field has no trailing comma.
-        intPos1 = CShort(InStr(2, strParts(intReturn), "\", vbBinaryCompare) - 2S)
+        intPos1 = InStr(2, strParts(intReturn), "\", vbBinaryCompare) - 2S
         strParts(intReturn) = Left(strParts(intReturn), intPos1 - 1) & Mid(strParts(intReturn), intPos1 + 1)
         m_Data = Join(strParts, vbCrLf)
         ' All apostrophe comments are normalised to " ' " and then removed, so the comment text
@@ -253,7 +253,7 @@ err_gettype:
         Dim strParts() As String
         Dim a_Char As String
         Dim n_Char As String
-        Dim chrPosY As Object
+        Dim intCharPos As Integer
         ' An empty m_Data makes Asc raise an error, which returns the REM line.
         Do While Asc(Right(m_Data, 1)) < 32
             m_Data = Left(m_Data, Len(m_Data) - 1)
@@ -271,21 +271,21 @@ err_gettype:
         strParts = Split(strFullCode, vbCrLf, , vbTextCompare)
         ' Skips the first line (the REM header) and the last line, which is empty because of the
         ' CRLF added at 245.
-        For intPos1 = CShort(LBound(strParts) + 1) To CShort(UBound(strParts) - 1)
+        For intPos1 = LBound(strParts) + 1 To UBound(strParts) - 1
             strParts(intPos1) = VarName(strParts(intPos1))
-            chrPosY = 1
+            intCharPos = 1
             ' The scan stops at the first ":", which is where the converted ":REM" comment starts,
             ' so words inside comments are never prefixed.
-            Do While (chrPosY <= Len(strParts(intPos1)) And Mid(strParts(intPos1), CInt(chrPosY), 1) <> ":")
-                a_Char = Mid(strParts(intPos1), CInt(chrPosY), 1)
-                n_Char = Mid(strParts(intPos1), CInt(chrPosY + 1), 1)
+            Do While (intCharPos <= Len(strParts(intPos1)) And Mid(strParts(intPos1), intCharPos, 1) <> ":")
+                a_Char = Mid(strParts(intPos1), intCharPos, 1)
+                n_Char = Mid(strParts(intPos1), intCharPos + 1, 1)
                 If (a_Char = "=" Or a_Char = " " Or a_Char = "(") And IsAlpha(n_Char) Then
                     ' VarName is applied to the whole rest of the line, but it only changes the
                     ' start. After a prefix is inserted, the next character is "_", which is not a
                     ' letter, so the same word is not prefixed twice.
-                    strParts(intPos1) = Left(strParts(intPos1), CInt(chrPosY)) & VarName(Mid(strParts(intPos1), CInt(chrPosY + 1)))
+                    strParts(intPos1) = Left(strParts(intPos1), intCharPos) & VarName(Mid(strParts(intPos1), intCharPos + 1))
                 End If
-                chrPosY += 1
+                intCharPos += 1
             Loop
         Next
         strFullCode = Join(strParts, vbCrLf)
@@ -371,7 +371,7 @@ err_getconst:
         Dim strTmp As String = m_Data
         ' Takes the text between the first character and the next double quote. For '"user32"
         ' Alias ...' this gives "user32".
-        Dim strLib As String = Mid(strTmp, 2, CInt(InStr(2, strTmp, """", vbTextCompare) - 2))
+        Dim strLib As String = Mid(strTmp, 2, InStr(2, strTmp, """", vbTextCompare) - 2)
 
         ' A name without a dot is lowercased and given ".dll", so "User32" matches IsDeclared. A
         ' name with a dot is kept as written, and IsDeclared compares case-sensitively.
@@ -384,7 +384,7 @@ err_getconst:
             ' of a quoted alias name.
             intPos2 = InStr(strTmp, "Alias") + 7
             If Mid(strTmp, intPos2 - 1, 1) = """" Then
-                wFunc = Mid(strTmp, intPos2, CInt(InStr(intPos2 + 1, strTmp, """", vbTextCompare) - intPos2))
+                wFunc = Mid(strTmp, intPos2, InStr(intPos2 + 1, strTmp, """", vbTextCompare) - intPos2)
             Else
                 wFunc = Mid(strTmp, intPos2 - 1, InStr(intPos2, strTmp, " ", vbTextCompare) - intPos2 + 1)
             End If
@@ -466,7 +466,7 @@ err_getsub:
         Dim intPos As Integer
         Dim intPos2 As Integer
         Dim strTmp As String = m_Data
-        Dim strLib As String = Mid(strTmp, 2, CInt(InStr(2, strTmp, """", vbTextCompare) - 2))
+        Dim strLib As String = Mid(strTmp, 2, InStr(2, strTmp, """", vbTextCompare) - 2)
 
         If InStr(strLib, ".") < 1 Then strLib = LCase(strLib) & ".dll"
 
@@ -475,7 +475,7 @@ err_getsub:
         If InStr(strTmp, """ Alias ") Then
             intPos2 = InStr(strTmp, "Alias") + 7
             If Mid(strTmp, intPos2 - 1, 1) = """" Then
-                wFunc = Mid(strTmp, intPos2, CInt(InStr(intPos2 + 1, strTmp, """", vbTextCompare) - intPos2))
+                wFunc = Mid(strTmp, intPos2, InStr(intPos2 + 1, strTmp, """", vbTextCompare) - intPos2)
             Else
                 wFunc = Mid(strTmp, intPos2 - 1, InStr(intPos2, strTmp, " ", vbTextCompare) - intPos2 + 1)
             End If
@@ -576,7 +576,7 @@ err_getfunc:
         Dim strComment, strFirst, strLine, strType As String
         Dim intPos As Short
         ' nach der Klammer wird aufgesplittet
-        intPos1 = CShort(InStr(strText, "(", vbBinaryCompare))
+        intPos1 = InStr(strText, "(", vbBinaryCompare)
         strFirst = Left(strText, intPos1)
         strLine = Right(strText, Len(strText) - intPos1)
         strText = strFirst & strLine
@@ -584,12 +584,12 @@ err_getfunc:
         strText = Replace(strText, ",", ", \" & vbCrLf & "\" & Space(3))
         ' ByRef soll raus und comment rein
         Do
-            intByRef = CShort(InStr(strText, "ByRef ", vbBinaryCompare))
+            intByRef = InStr(strText, "ByRef ", vbBinaryCompare)
             If intByRef > 0 Then
                 strComment = ""
-                intPos1 = CShort(InStr(intByRef, strText, "\", vbBinaryCompare))
+                intPos1 = InStr(intByRef, strText, "\", vbBinaryCompare)
                 If intPos1 = 0 Then
-                    intPos1 = CShort(InStr(intByRef, strText, ")", vbBinaryCompare))
+                    intPos1 = InStr(intByRef, strText, ")", vbBinaryCompare)
                     ' The last parameter has no "\" to carry a comment, so a ":REM" is started
                     ' after the ")".
                     strComment = ":REM"
@@ -601,26 +601,26 @@ err_getfunc:
             strText = Replace(strText, " As As ", " As ")
             strText = Replace(strText, " as ", " As ")
             ' comment vor oder hinter die Klammer, es kann nur einen geben
-            intPos2 = CShort(InStr(strText, " As ", vbBinaryCompare))
+            intPos2 = InStr(strText, " As ", vbBinaryCompare)
             If intPos2 > 0 Then
 
                 ' out or ByVal ?
                 strComment = ""
-                intPos1 = CShort(InStr(intPos2, strText, "\", vbBinaryCompare))
+                intPos1 = InStr(intPos2, strText, "\", vbBinaryCompare)
                 If intPos1 = 0 Then
-                    intPos1 = CShort(InStr(intPos2, strText, ")", vbBinaryCompare))
+                    intPos1 = InStr(intPos2, strText, ")", vbBinaryCompare)
                     If Mid(strText, intPos1 + 1, 1) <> ":" And InStr(strText, ":REM") = 0 Then strComment = ":REM"
                 End If
                 strType = " Type "
-                intPos = CShort(InStr(intPos2 + 4, strText, ",", vbBinaryCompare))
-                If intPos < 1 Then intPos = CShort(InStr(intPos2 + 4, strText, ")", vbBinaryCompare))
+                intPos = InStr(intPos2 + 4, strText, ",", vbBinaryCompare)
+                If intPos < 1 Then intPos = InStr(intPos2 + 4, strText, ")", vbBinaryCompare)
                 If intPos < 1 Then
-                    intPos = CShort(Len(strText))
+                    intPos = Len(strText)
                     ' With no comma or ")" after it, the type is the function's return type and is
                     ' labelled " returns ".
                     strType = " returns "
                 End If
-                intPos1 = CShort(InStr(1, strText, ":REM", vbBinaryCompare))
+                intPos1 = InStr(1, strText, ":REM", vbBinaryCompare)
                 If intPos1 = 0 Then
                     strComment = strComment & strType & Mid(strText, intPos2 + 4, intPos - intPos2 - 4)
                 Else
@@ -628,20 +628,20 @@ err_getfunc:
                     strComment = Mid(strText, intPos1, intPos1 - intPos2 + 4) & strComment & "," & strType & Mid(strText, intPos2 + 4, intPos1 - intPos2 - 4)
                 End If
                 ' um die Kommenter
-                intPos1 = CShort(InStr(intPos2, strText, vbCrLf, vbBinaryCompare))
-                If intPos1 < 1 Then intPos1 = CShort(Len(strText))
+                intPos1 = InStr(intPos2, strText, vbCrLf, vbBinaryCompare)
+                If intPos1 < 1 Then intPos1 = Len(strText)
                 strText = Left(strText, intPos2 - 1) & Mid(strText, intPos, intPos1 - intPos) & strComment & Mid(strText, intPos1)
             End If
         Loop Until intByRef = 0 And intPos2 = 0
         strParts = Split(strText, vbCrLf, , vbTextCompare)
-        For intPos1 = CShort(LBound(strParts)) To CShort(UBound(strParts))
+        For intPos1 = LBound(strParts) To UBound(strParts)
             ' Type Informationen erstmal weghängen
             ' Ist das Space da?
-            intPos = CShort(InStr(1, strParts(intPos1), ", \ Type", vbBinaryCompare))
+            intPos = InStr(1, strParts(intPos1), ", \ Type", vbBinaryCompare)
             ' Kann auch Var Type; \ Variable byval sein
             If intPos = 0 Then
-                intPos = CShort(InStr(1, strParts(intPos1), ":REM Type", vbBinaryCompare))
-                If (intPos <> 0) AndAlso (InStr(1, strParts(intPos1), ")", vbBinaryCompare) < intPos) Then intPos = CShort(InStr(1, strParts(intPos1), ")", vbBinaryCompare))
+                intPos = InStr(1, strParts(intPos1), ":REM Type", vbBinaryCompare)
+                If (intPos <> 0) AndAlso (InStr(1, strParts(intPos1), ")", vbBinaryCompare) < intPos) Then intPos = InStr(1, strParts(intPos1), ")", vbBinaryCompare)
             End If
             If intPos <> 0 Then
                 strParts(intPos1) = Left(strParts(intPos1), intPos - 1) & "{}" & Mid(strParts(intPos1), intPos)
@@ -652,21 +652,21 @@ err_getfunc:
                 ' last line gets Nothing.
                 strParts(intPos1) = FixPointers(m_Name, strParts(intPos1), strParts(intPos1 + 1))
             Else
-                strParts(intPos1) = FixPointers(m_Name, strParts(intPos1), CStr(Nothing))
+                strParts(intPos1) = FixPointers(m_Name, strParts(intPos1), Nothing)
             End If
             ' Entscheidung ob Referenz-Symbol oder nicht!
             If InStr(1, strParts(intPos1), "^", vbTextCompare) > 0 And InStr(1, strParts(intPos1), "$", vbTextCompare) > 0 Then
                 strParts(intPos1) = Replace(strParts(intPos1), "^", "")
             End If
             ' Parameter neu einordnen (Optional)
-            intPos = CShort(InStr(1, strParts(intPos1), " Optional ", vbBinaryCompare))
+            intPos = InStr(1, strParts(intPos1), " Optional ", vbBinaryCompare)
             If intPos > 1 Then
                 ' "Optional" is removed together with any "= default" up to the next "," or ")".
                 strParts(intPos1) = Left(strParts(intPos1), intPos - 1) & Mid(strParts(intPos1), InStr(intPos + 1, strParts(intPos1), " "))
-                intPos = CShort(InStr(1, strParts(intPos1), "=", vbBinaryCompare))
+                intPos = InStr(1, strParts(intPos1), "=", vbBinaryCompare)
                 If intPos > 1 Then
-                    intPos2 = CShort(InStr(intPos, strParts(intPos1), ",", vbBinaryCompare))
-                    If intPos2 = 0 Then intPos2 = CShort(InStr(intPos, strParts(intPos1), ")", vbBinaryCompare))
+                    intPos2 = InStr(intPos, strParts(intPos1), ",", vbBinaryCompare)
+                    If intPos2 = 0 Then intPos2 = InStr(intPos, strParts(intPos1), ")", vbBinaryCompare)
                     If intPos2 > 0 Then
                         strParts(intPos1) = Left(strParts(intPos1), intPos - 1) & Mid(strParts(intPos1), intPos2)
                     End If
@@ -691,12 +691,12 @@ err_formatdec:
         Dim intPos, intLen1, intLen2 As Short
         intLen1 = 0
         strParts = Split(mData, vbCrLf, , vbTextCompare)
-        For intPos = CShort(LBound(strParts)) To CShort(UBound(strParts))
+        For intPos = LBound(strParts) To UBound(strParts)
             ' Searching from 2 keeps the leading continuation "\" and cuts off a trailing "\
             ' comment". ":REM" comments are dropped too.
-            intLen2 = CShort(InStr(2, strParts(intPos), "\", vbBinaryCompare))
+            intLen2 = InStr(2, strParts(intPos), "\", vbBinaryCompare)
             If intLen2 > 1 Then strParts(intPos) = Left(strParts(intPos), intLen2 - 1)
-            intLen2 = CShort(InStr(1, strParts(intPos), ":REM ", vbBinaryCompare))
+            intLen2 = InStr(1, strParts(intPos), ":REM ", vbBinaryCompare)
             If intLen2 <> 0 Then strParts(intPos) = Left(strParts(intPos), intLen2 - 1)
             Do While Left(strParts(intPos), 3) = "\  "
                 strParts(intPos) = Replace(strParts(intPos), "\  ", "\ ")
@@ -707,9 +707,9 @@ err_formatdec:
                 strParts(intPos) = "\" & vbCrLf & "\ " & strParts(intPos)
                 ' The 3 subtracted characters are the "\" and CRLF placed before this part, so the
                 ' count covers only the new line.
-                intLen1 = CShort(Len(strParts(intPos)) - 3)
+                intLen1 = Len(strParts(intPos)) - 3
             Else
-                intLen1 += CShort(Len(strParts(intPos)))
+                intLen1 += Len(strParts(intPos))
             End If
         Next
         mData = Join(strParts, " ")
@@ -808,7 +808,7 @@ err_formatdec:
         ' "cch" plus the next three characters must also appear in this line before the string is
         ' treated as a buffer.
         If (InStr(1, strText, "$", vbBinaryCompare) >= 1) And (InStr(1, strNext, "cch", vbBinaryCompare) >= 1) Then
-            Dim intPos As Short = CShort(InStr(1, strNext, "cch", vbBinaryCompare))
+            Dim intPos As Short = InStr(1, strNext, "cch", vbBinaryCompare)
             strPrevious = Mid(strNext, intPos + 3, 3)
             If InStr(1, strText, strPrevious, vbBinaryCompare) >= 1 Then strText = Replace(strText, "$", "%", , 1)
         End If
@@ -824,20 +824,20 @@ err_formatdec:
         If InStr(1, strText, "$", vbBinaryCompare) >= 1 Then
             ' Not for First :)
             strPtrX = "lp"
-            intPtr = CShort(InStr(1, strText, strPtrX, vbBinaryCompare))
+            intPtr = InStr(1, strText, strPtrX, vbBinaryCompare)
             If intPtr <= 1 Then
                 strPtrX = "p"
-                intPtr = CShort(InStr(1, strText, strPtrX, vbBinaryCompare))
+                intPtr = InStr(1, strText, strPtrX, vbBinaryCompare)
             End If
             If intPtr >= 1 Then
                 If intPtr = 1 Then
-                    strPrevious = CStr(Nothing)
+                    strPrevious = Nothing
                 Else
                     strPrevious = Mid(strText, intPtr - 1, 1)
                 End If
                 If (strPrevious = " ") Or (strPrevious = "(") Or (strPrevious = "^") Then
-                    If IsAlphaUC(Mid(strText, intPtr + CInt(Len(strPtrX)), 1)) Then
-                        strPrevious = CStr(Nothing)
+                    If IsAlphaUC(Mid(strText, intPtr + Len(strPtrX), 1)) Then
+                        strPrevious = Nothing
                         strText = Left(strText, intPtr - 1) & strPrevious & Mid(strText, intPtr + Len(strPtrX))
                     End If
                 End If
@@ -872,15 +872,15 @@ err_formatdec:
     Private Function PointerMunge(ByRef strText As String, ByRef strPtr As String) As String
         Dim strPrev As String
         Dim intPtr As Short
-        intPtr = CShort(InStr(1, strText, strPtr, vbBinaryCompare))
+        intPtr = InStr(1, strText, strPtr, vbBinaryCompare)
         If intPtr >= 2 Or Left(strText, Len(strPtr)) = strPtr Then
             strPrev = Mid(strText, intPtr - 1, 1)
             If strPrev = " " Or strPrev = "(" Or strPrev = "^" Then
                 If IsAlphaUC(Mid(strText, intPtr + Len(strPtr), 1)) Then
                     strPrev = "^"
                     If strPtr = "pp" And InStr(1, strText, "$", vbBinaryCompare) < 1 Then strPrev = "^p"
-                    If InStr(1, strText, "$", vbBinaryCompare) < 1 Then strPrev = CStr(Nothing)
-                    If InStr(1, strText, "{}", vbBinaryCompare) >= 1 Then strPrev = CStr(Nothing)
+                    If InStr(1, strText, "$", vbBinaryCompare) < 1 Then strPrev = Nothing
+                    If InStr(1, strText, "{}", vbBinaryCompare) >= 1 Then strPrev = Nothing
                     strText = Left(strText, intPtr - 1) & strPrev & Mid(strText, intPtr + Len(strPtr))
                 End If
             End If
