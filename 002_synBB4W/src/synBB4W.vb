@@ -183,7 +183,7 @@ Public Class synBB4W
                     strParts(intReturn) = Left(strParts(intReturn), intPos2 - 1) & strLine & Mid(strParts(intReturn), intPos2)
                 End If
             End If
-            ' Runs after the move at 172, so the array bound now sits after the element type's
+            ' Runs after the move above, so the array bound now sits after the element type's
             ' "{}". The rewrite that follows depends on that layout.
             If InStr(1, strParts(intReturn), "{}(") > 1 Then
                 intPos1 = InStr(1, strParts(intReturn), "(")
@@ -234,7 +234,7 @@ Public Class synBB4W
         Loop
         m_Data = Replace(m_Data, " ' ", " ")
 
-        strCode = strCode & "\" & Left(m_Data, Len(m_Data)) & vbCrLf & "\    }"
+        strCode = strCode & "\" & m_Data & vbCrLf & "\    }"
 
         ' A false AutoFormat collapses the multi-line layout into long lines.
         If Not m_AutoFormat Then
@@ -270,7 +270,7 @@ err_gettype:
 
         strParts = Split(strFullCode, vbCrLf, , vbTextCompare)
         ' Skips the first line (the REM header) and the last line, which is empty because of the
-        ' CRLF added at 245.
+        ' CRLF added after m_Data above.
         For intPos1 = LBound(strParts) + 1 To UBound(strParts) - 1
             strParts(intPos1) = VarName(strParts(intPos1))
             intCharPos = 1
